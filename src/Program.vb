@@ -1,0 +1,57 @@
+Imports System.IO
+Imports System.IO.Pipes
+Imports System.Runtime.InteropServices
+Imports System.Text
+Imports System.Threading
+
+Module Program
+
+    <DllImport("user32.dll")>
+    Private Function AllowSetForegroundWindow(dwProcessId As Integer) As Boolean
+    End Function
+
+    Friend ReadOnly PipeName As String = $"AlviTra_{Environment.UserName}"
+    Friend NeuStarten As Boolean
+
+    <STAThread>
+    Public Sub Main(args() As String)
+        Dim second As Boolean
+        ' Only the process that creates this session-wide mutex runs the UI. The mutex stays held
+        ' until Application.Run returns.
+        Using New Mutex(True, "Local\AlviTra_SingleInstance", second)
+            If Not second Then
+                ' Startargumente an den schon laufenden Prozess uebergeben
+                Try
+                    ' With -1, any process, including the running instance, may bring its window
+                    ' to the foreground. Without it, Windows can refuse the focus change.
+                    Call AllowSetForegroundWindow(-1)
+                    Using pipe As New NamedPipeClientStream(".", PipeName, PipeDirection.Out)
+                        ' Waits up to 3 s. Any failure is swallowed, and this process exits either
+                        ' way.
+                        pipe.Connect(3000)
+                        ' NUL cannot occur inside a command-line argument, so the receiver can
+                        ' split on it. No arguments send zero bytes.
+                        Dim b = Encoding.UTF8.GetBytes(String.Join(vbNullChar, args))
+                        pipe.Write(b, 0, b.Length)
+                    End Using
+                Catch
+                End Try
+                Return
+            End If
+            Try
+                Dim AltDatei = Environment.ProcessPath & ".alt"
+                ' A missing or locked file is ignored.
+                File.Delete(AltDatei)
+            Catch
+            End Try
+            Application.SetHighDpiMode(HighDpiMode.PerMonitorV2)
+            Application.EnableVisualStyles()
+            Application.SetCompatibleTextRenderingDefault(False)
+            Application.Run(New MainForm(args))
+        End Using
+        ' Starts only after the mutex is released, so the new process becomes the primary
+        ' instance.
+        If NeuStarten Then Process.Start(Environment.ProcessPath)
+    End Sub
+
+End Module
