@@ -101,7 +101,6 @@ Partial Class ConnectionPanel
         Adresse.Dock = DockStyle.Top
         Adresse.Location = New Point(0, 25)
         Adresse.Name = "Adresse"
-        Adresse.PlaceholderText = "Adresse"
         Adresse.Size = New Size(800, 23)
         Adresse.TabIndex = 1
         ' 

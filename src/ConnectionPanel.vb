@@ -211,7 +211,7 @@ Partial Public Class ConnectionPanel
     Private Sub HerunterladenNach() Handles HerunterladenItem.Click
         Dim objekte = Ausgewaehlt()
         If objekte.Count = 0 Then Return
-        Using f As New FolderBrowserDialog() With {.Description = "Zielordner für den Download", .UseDescriptionForTitle = True}
+        Using f As New FolderBrowserDialog() With {.Description = "Zielordner für den Download"}
             If f.ShowDialog(Me) <> DialogResult.OK Then Return
             For Each d In objekte
                 Queue.Hinzufuegen(TransferJob.Runter(d, f.SelectedPath))

@@ -63,7 +63,7 @@ Friend Class FtpRemote : Inherits RemoteClient
         ' A certificate without policy errors is accepted. Otherwise acceptance depends on Pruefen
         ' confirming the SHA-256 fingerprint.
         AddHandler _c.ValidateCertificate, Sub(s, e) e.Accept = e.PolicyErrors = 0 OrElse
-            Pruefen("TLS SHA256:" & e.Certificate.GetCertHashString(Security.Cryptography.HashAlgorithmName.SHA256))
+            Pruefen("TLS SHA256:" & BitConverter.ToString(Security.Cryptography.SHA256.Create().ComputeHash(e.Certificate.GetRawCertData())).Replace("-", ""))
         Await _c.Connect(ct)
     End Function
     Protected Overrides Async Function ListeCore(pfad As String) As Task(Of List(Of RemoteItem))

@@ -13,7 +13,7 @@ Public Class MainForm
     Public Sub New(args() As String)
         InitializeComponent()
         _titel = Text
-        Icon = Icon.ExtractAssociatedIcon(Environment.ProcessPath)
+        Icon = Icon.ExtractAssociatedIcon(Application.ExecutablePath)
 
         _startArgumente = args
 
@@ -27,7 +27,7 @@ Public Class MainForm
         Leiste.Renderer = New ToolStripProfessionalRenderer() With {.RoundedEdges = False}
         Schnell.Renderer = New ToolStripProfessionalRenderer() With {.RoundedEdges = False}
 
-        RemoteClient.Vertrauen = Function(t, fp) Invoke(Of Boolean)(Function() Dialoge.Vertrauen(Me, t, fp))
+        RemoteClient.Vertrauen = Function(t, fp) CBool(Invoke(New Func(Of Boolean)(Function() Dialoge.Vertrauen(Me, t, fp))))
 
         ' Gespeicherte Fensterposition auf den Arbeitsbereich des Bildschirms begrenzen.
         Dim rechteck = AppSettings.Current.Fenster
@@ -269,7 +269,7 @@ Public Class MainForm
 
     ' Lädt das Update von der offiziellen Quelle, prüft die Version und ersetzt dann die laufende EXE.
     Private Async Sub UpdateSuchen() Handles UpdateKnopf.Click
-        Dim exe = Environment.ProcessPath
+        Dim exe = Application.ExecutablePath
         Dim neu = exe & ".neu"
         Try
             UseWaitCursor = True
@@ -290,7 +290,8 @@ Public Class MainForm
             ElseIf MessageBox.Show(Me, $"Version {neueVersion} ist verfügbar. Jetzt installieren und neu starten?", "Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
                 File.Delete(neu)
             Else
-                File.Move(exe, exe & ".alt", True)
+                File.Delete(exe & ".alt")
+                File.Move(exe, exe & ".alt")
                 File.Move(neu, exe)
                 Program.NeuStarten = True
                 Close()

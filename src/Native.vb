@@ -104,7 +104,7 @@ Friend Module Native
     Public Sub Verknuepfung(datei As String, argumente As String, beschreibung As String)
         Dim sl = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(
                        New Guid("00021401-0000-0000-C000-000000000046"))), IShellLinkW)
-        Dim exe = Environment.ProcessPath
+        Dim exe = Application.ExecutablePath
         sl.SetPath(exe)
         sl.SetArguments(argumente)
         sl.SetDescription(beschreibung)

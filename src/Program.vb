@@ -39,19 +39,18 @@ Module Program
                 Return
             End If
             Try
-                Dim AltDatei = Environment.ProcessPath & ".alt"
+                Dim AltDatei = Application.ExecutablePath & ".alt"
                 ' A missing or locked file is ignored.
                 File.Delete(AltDatei)
             Catch
             End Try
-            Application.SetHighDpiMode(HighDpiMode.PerMonitorV2)
             Application.EnableVisualStyles()
             Application.SetCompatibleTextRenderingDefault(False)
             Application.Run(New MainForm(args))
         End Using
         ' Starts only after the mutex is released, so the new process becomes the primary
         ' instance.
-        If NeuStarten Then Process.Start(Environment.ProcessPath)
+        If NeuStarten Then Process.Start(Application.ExecutablePath)
     End Sub
 
 End Module

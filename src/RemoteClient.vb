@@ -27,7 +27,7 @@ Public MustInherit Class RemoteClient
     ''' <summary>Erzeugt den passenden Client je Protokoll.</summary>
     Public Shared Function Erzeugen(t As Target) As RemoteClient
         ' Every protocol other than Sftp gets the FTP client.
-        If t.Protokoll = ProtokollTyp.Sftp Then Return New SftpRemote(t) Else Return New FtpRemote(t)
+        If t.Protokoll = Protokoll.SFTP Then Return New SftpRemote(t) Else Return New FtpRemote(t)
     End Function
 
     ''' <summary>Prüft einen Server-Fingerabdruck gegen das gepinnte Ziel bzw. den

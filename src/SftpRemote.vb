@@ -45,18 +45,16 @@ Friend Class SftpRemote : Inherits RemoteClient
         End Try
     End Function
     Protected Overrides Function DownloadCore(remote As String, strom As IO.Stream, fortschritt As Action(Of Long), ct As Threading.CancellationToken) As Task
-        Return _c.DownloadFileAsync(remote, strom, New Prog(Of Renci.SshNet.DownloadFileProgressReport)(
-                   Sub(p) fortschritt?.Invoke(CLng(p.TotalBytesDownloaded))), ct)
+        Return Task.Run(Sub() _c.DownloadFile(remote, strom, Sub(n) fortschritt?.Invoke(CLng(n))), ct)
     End Function
     Protected Overrides Function UploadCore(strom As IO.Stream, remote As String, fortschritt As Action(Of Long), ct As Threading.CancellationToken) As Task
-        Return _c.UploadFileAsync(strom, remote, True, New Prog(Of Renci.SshNet.UploadFileProgressReport)(
-                   Sub(p) fortschritt?.Invoke(CLng(p.TotalBytesUploaded))), ct)
+        Return Task.Run(Sub() _c.UploadFile(strom, remote, True, Sub(n) fortschritt?.Invoke(CLng(n))), ct)
     End Function
     Protected Overrides Function LoeschenCore(item As RemoteItem) As Task
         ' A link is removed with a file delete even when it points to a folder. Only real folders
         ' take the folder delete.
         If item.IsDir AndAlso Not item.IsLink Then
-            Return _c.DeleteDirectoryAsync(item.FullPath, Threading.CancellationToken.None)
+            Return Task.Run(Sub() _c.DeleteDirectory(item.FullPath))
         Else
             Return _c.DeleteFileAsync(item.FullPath, Threading.CancellationToken.None)
         End If
@@ -65,10 +63,10 @@ Friend Class SftpRemote : Inherits RemoteClient
         Return _c.RenameFileAsync(von, nach, Threading.CancellationToken.None)
     End Function
     Protected Overrides Function OrdnerCore(pfad As String) As Task
-        Return _c.CreateDirectoryAsync(pfad, Threading.CancellationToken.None)
+        Return Task.Run(Sub() _c.CreateDirectory(pfad))
     End Function
     Protected Overrides Function ExistiertCore(pfad As String) As Task(Of Boolean)
-        Return _c.ExistsAsync(pfad, Threading.CancellationToken.None)
+        Return Task.Run(Function() _c.Exists(pfad))
     End Function
     Protected Overrides Function RechteCore(pfad As String, modus As Integer) As Task
         ' CShort throws an overflow error for modes above 32767.
@@ -113,7 +111,7 @@ Friend Class SftpRemote : Inherits RemoteClient
                                            ' fails.
                                            e.CanTrust = Pruefen(String.Format("{0} SHA256:{1}", e.HostKeyName, e.FingerPrintSHA256))
                                        End Sub
-        Await _c.ConnectAsync(ct)
+        Await Task.Run(Sub() _c.Connect(), ct)
     End Function
 
 End Class

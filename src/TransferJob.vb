@@ -27,7 +27,7 @@ Public Class TransferJob
         Dim pfad = IO.Path.Combine(ordner, name)
         Dim basis = IO.Path.GetFullPath(If(String.IsNullOrEmpty(ordner), ".", ordner))
         ' The trailing separator stops "C:\ab\f" from passing as inside "C:\a".
-        If Not IO.Path.EndsInDirectorySeparator(basis) Then basis &= IO.Path.DirectorySeparatorChar
+        If Not basis.EndsWith(IO.Path.DirectorySeparatorChar) Then basis &= IO.Path.DirectorySeparatorChar
         Dim voll = IO.Path.GetFullPath(If(String.IsNullOrEmpty(pfad), ".", pfad))
         ' Rejects names that resolve outside the target folder, such as "..\x". The unresolved
         ' combined path is returned.
