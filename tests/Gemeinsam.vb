@@ -6,15 +6,30 @@ Imports System.Threading
 ''' <summary>Targets on the local test servers (tests/servers) and the helpers that GUI tests share.</summary>
 Friend Module Gemeinsam
 
-    Public Const Benutzer As String = "alvitra"
-
     Public Function Ziel(p As Protokoll, Optional name As String = Nothing) As Target
-        Dim t As New Target With {.Name = If(name, p.ToString()), .Protokoll = p, .Host = "127.0.0.1", .Benutzer = Benutzer, .Passwort = Benutzer}
+        Dim t As New Target With {.Name = If(name, p.ToString()), .Protokoll = p, .Host = "127.0.0.1", .Benutzer = "alvitra", .Passwort = "alvitra"}
         t.Port = If(p = Protokoll.SFTP, 2222, If(p = Protokoll.FTPS_implizit, 2990, 2121))
         Return t
     End Function
 
-    ''' <summary>A fresh local folder and a fresh folder below the test user's home on the servers.</summary>
+    ''' <summary>Connects once and stores the server's fingerprint, as a confirmed trust prompt does.</summary>
+    Public Function Vertraut(t As Target) As Target
+        RemoteClient.Vertrauen = Function(z, fp)
+                                     t.HostKey = fp
+                                     Return True
+                                 End Function
+        Using c = RemoteClient.Erzeugen(t)
+            c.HomeAsync().GetAwaiter().GetResult()
+        End Using
+        Return t
+    End Function
+
+    Public ReadOnly Property Einstellungen As String
+        Get
+            Return File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "AlviTra", "settings.json"))
+        End Get
+    End Property
+
     Public Function LokalerOrdner() As String
         Dim pfad = Path.Combine(Path.GetTempPath(), "alvitra-test", Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(pfad)
@@ -40,12 +55,12 @@ Friend Module Gemeinsam
         fehler?.Throw()
     End Sub
 
-    ''' <summary>Hands the next window that opens (a modal dialog) to antwort, on the UI thread.</summary>
-    Public Sub Antworten(antwort As Action(Of Form))
+    ''' <summary>Hands the next window that opens and fits passt (a modal dialog) to antwort, on the UI thread.</summary>
+    Public Sub Antworten(passt As Func(Of Form, Boolean), antwort As Action(Of Form))
         Dim offen = Application.OpenForms.Cast(Of Form).ToList()
         Dim uhr As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler uhr.Tick, Sub()
-                                 Dim neu = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso Not offen.Contains(f))
+                                 Dim neu = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso Not offen.Contains(f) AndAlso passt(f))
                                  If neu Is Nothing Then Return
                                  uhr.Dispose()
                                  antwort(neu)
@@ -53,21 +68,28 @@ Friend Module Gemeinsam
         uhr.Start()
     End Sub
 
-    ''' <summary>Answers the next dialog with the button of that text and hands back the dialog's title and text.</summary>
-    Public Function Klicken(knopf As String) As Func(Of String)
-        Dim gesehen = ""
-        Antworten(Sub(f)
+    Private Function Knopf(f As Form, text As String) As Button
+        Return Steuerelemente(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = text)
+    End Function
+
+    ''' <summary>Answers the next dialog that has a button of that text with it; hands back the dialog's title and message.</summary>
+    Public Function Klicken(text As String) As Func(Of String)
+        Dim gesehen As String = Nothing
+        Antworten(Function(f) Knopf(f, text) IsNot Nothing,
+                  Sub(f)
                       gesehen = f.Text & vbLf & CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f))
-                      Steuerelemente(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = knopf).PerformClick()
+                      Knopf(f, text).PerformClick()
                   End Sub)
         Return Function() gesehen
     End Function
 
     ''' <summary>Enters a file name in the next file dialog and confirms it.</summary>
     Public Sub DateiWaehlen(pfad As String)
-        Antworten(Sub(f)
-                      Steuerelemente(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = pfad
-                      Steuerelemente(f).OfType(Of Button)().First(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))).PerformClick()
+        Dim eingabe = Function(f As Form) Steuerelemente(f).OfType(Of ComboBox)().FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+        Antworten(Function(f) eingabe(f) IsNot Nothing,
+                  Sub(f)
+                      eingabe(f).Text = pfad
+                      If Knopf(f, "Save") IsNot Nothing Then Knopf(f, "Save").PerformClick() Else Knopf(f, "Open").PerformClick()
                   End Sub)
     End Sub
 
