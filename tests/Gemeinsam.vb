@@ -36,22 +36,38 @@ Friend Module Gemeinsam
         Return pfad
     End Function
 
-    ''' <summary>Runs a GUI test on its own STA thread, as the program's UI thread, and rethrows its failure.</summary>
+    Private _oberflaeche As Control
+
+    ''' <summary>Runs a GUI test on the one UI thread of the test run, inside its message loop as in the
+    ''' program, and rethrows its failure. Open windows are closed afterwards.</summary>
     Public Sub Gui(aktion As Action)
+        If _oberflaeche Is Nothing Then
+            Dim bereit As New ManualResetEventSlim
+            Dim t As New Thread(Sub()
+                                    Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
+                                    _oberflaeche = New Control()
+                                    _oberflaeche.CreateControl()
+                                    bereit.Set()
+                                    Application.Run()
+                                End Sub) With {.IsBackground = True}
+            t.SetApartmentState(ApartmentState.STA)
+            t.Start()
+            bereit.Wait()
+        End If
+        Dim fertig As New ManualResetEventSlim
         Dim fehler As ExceptionDispatchInfo = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    aktion()
-                                Catch ex As Exception
-                                    fehler = ExceptionDispatchInfo.Capture(ex)
-                                End Try
-                                For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                    f.Dispose()
-                                Next
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        If Not t.Join(TimeSpan.FromMinutes(2)) Then Throw New TimeoutException("GUI-Test hängt")
+        _oberflaeche.BeginInvoke(New Action(Sub()
+                                                Try
+                                                    aktion()
+                                                Catch ex As Exception
+                                                    fehler = ExceptionDispatchInfo.Capture(ex)
+                                                End Try
+                                                For Each f In Application.OpenForms.Cast(Of Form).ToList()
+                                                    f.Dispose()
+                                                Next
+                                                fertig.Set()
+                                            End Sub))
+        If Not fertig.Wait(TimeSpan.FromMinutes(2)) Then Throw New TimeoutException("GUI-Test hängt")
         fehler?.Throw()
     End Sub
 
@@ -90,6 +106,15 @@ Friend Module Gemeinsam
                   Sub(f)
                       eingabe(f).Text = pfad
                       If Knopf(f, "Save") IsNot Nothing Then Knopf(f, "Save").PerformClick() Else Knopf(f, "Open").PerformClick()
+                  End Sub)
+    End Sub
+
+    ''' <summary>Types text into the next input box and confirms it.</summary>
+    Public Sub Eingeben(text As String)
+        Antworten(Function(f) Steuerelemente(f).OfType(Of TextBox)().Any() AndAlso Knopf(f, "OK") IsNot Nothing,
+                  Sub(f)
+                      Steuerelemente(f).OfType(Of TextBox)().First().Text = text
+                      Knopf(f, "OK").PerformClick()
                   End Sub)
     End Sub
 
