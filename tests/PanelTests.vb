@@ -202,4 +202,64 @@ Public Class PanelTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub LaufendeUebertragungZeigtFortschrittFragtVorDemSchliessenUndBrichtAb()
+        AppSettings.Current.Ziele.Add(Ziel(Protokoll.FTP, "ftp"))
+        Dim gross = Path.Combine(LokalerOrdner(), Guid.NewGuid().ToString("N") & ".bin")
+        Using s = File.Create(gross)
+            s.SetLength(1L << 30)
+        End Using
+        Gui(Sub()
+                Using m As New MainForm({"/open", "ftp", "/path", _ordner})
+                    m.Show()
+                    Dim p = Panel(m)
+                    Warten(Function() Namen(p).Contains("a.txt"))
+                    p.Queue.Hinzufuegen(TransferJob.Hoch(gross, _ordner))
+                    Warten(Function() m.Text.Contains(" % – ") AndAlso p.Transfer.Visible)
+                    Dim frage = Klicken("No")
+                    p.SchliessenKnopf.PerformClick()
+                    Assert.EndsWith("Trotzdem schließen?", frage())
+                    Assert.Same(p, Panel(m))
+                    frage = Klicken("No")
+                    m.Close()
+                    Assert.EndsWith("Trotzdem beenden?", frage())
+                    Assert.True(m.Visible)
+
+                    Dim abbrechen = Steuerelemente(p.Transfer).OfType(Of LinkLabel)().Single()
+                    GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(abbrechen, {New LinkLabelLinkClickedEventArgs(abbrechen.Links(0))})
+                    Warten(Function() Not p.Queue.Beschaeftigt AndAlso Not m.Text.Contains("%"))
+                    Assert.Empty(p.Queue.Fehler)
+                    ' The folder is listed anew after the batch.
+                    Warten(Function() Namen(p).Contains(Path.GetFileName(gross)))
+                End Using
+            End Sub)
+        Using c = RemoteClient.Erzeugen(Ziel(Protokoll.FTP))
+            c.LoeschenAsync(New RemoteItem With {.FullPath = Hilfe.RJoin(_ordner, Path.GetFileName(gross))}).Wait()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ZweiterStartUebergibtSeineArgumenteDemLaufendenProgramm()
+        AppSettings.Current.Speichern()
+        Dim datei = Path.Combine(LokalerOrdner(), Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllText(datei, "über die Pipe")
+        ' The program as built, with its configuration, not the test run's shadow copy.
+        Dim programm = $"""{New Uri(GetType(MainForm).Assembly.CodeBase).LocalPath}"""
+        Using erster = Diagnostics.Process.Start(New ProcessStartInfo("mono", programm) With {.UseShellExecute = False})
+            Try
+                ' The running program's pipe server binds its socket anew.
+                Dim socket = Path.Combine(Path.GetTempPath(), "CoreFxPipe_" & Program.PipeName)
+                Warten(Function() File.Exists(socket) AndAlso File.GetLastWriteTimeUtc(socket) >= erster.StartTime.ToUniversalTime().AddSeconds(-1))
+                Using zweiter = Diagnostics.Process.Start(New ProcessStartInfo("mono", $"{programm} /send sftp ""{datei}""") With {.UseShellExecute = False})
+                    Assert.True(zweiter.WaitForExit(30000))
+                End Using
+                Using c = RemoteClient.Erzeugen(_ziel)
+                    Warten(Function() c.ExistiertAsync(Hilfe.RJoin(_home, Path.GetFileName(datei))).Result)
+                End Using
+            Finally
+                erster.Kill()
+            End Try
+        End Using
+    End Sub
+
 End Class
