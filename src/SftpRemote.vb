@@ -45,10 +45,24 @@ Friend Class SftpRemote : Inherits RemoteClient
         End Try
     End Function
     Protected Overrides Function DownloadCore(remote As String, strom As IO.Stream, fortschritt As Action(Of Long), ct As Threading.CancellationToken) As Task
-        Return Task.Run(Sub() _c.DownloadFile(remote, strom, Sub(n) fortschritt?.Invoke(CLng(n))), ct)
+        ' Cancelling sets IsDownloadCanceled, which ends SSH.NET's transfer loop; the token then
+        ' throws so that the caller sees a cancelled transfer, not a finished one.
+        Return Task.Run(Sub()
+                            Dim ar = DirectCast(_c.BeginDownloadFile(remote, strom, Nothing, Nothing, Sub(n) fortschritt?.Invoke(CLng(n))), Renci.SshNet.Sftp.SftpDownloadAsyncResult)
+                            Using ct.Register(Sub() ar.IsDownloadCanceled = True)
+                                _c.EndDownloadFile(ar)
+                            End Using
+                            ct.ThrowIfCancellationRequested()
+                        End Sub, ct)
     End Function
     Protected Overrides Function UploadCore(strom As IO.Stream, remote As String, fortschritt As Action(Of Long), ct As Threading.CancellationToken) As Task
-        Return Task.Run(Sub() _c.UploadFile(strom, remote, True, Sub(n) fortschritt?.Invoke(CLng(n))), ct)
+        Return Task.Run(Sub()
+                            Dim ar = DirectCast(_c.BeginUploadFile(strom, remote, True, Nothing, Nothing, Sub(n) fortschritt?.Invoke(CLng(n))), Renci.SshNet.Sftp.SftpUploadAsyncResult)
+                            Using ct.Register(Sub() ar.IsUploadCanceled = True)
+                                _c.EndUploadFile(ar)
+                            End Using
+                            ct.ThrowIfCancellationRequested()
+                        End Sub, ct)
     End Function
     Protected Overrides Function LoeschenCore(item As RemoteItem) As Task
         ' A link is removed with a file delete even when it points to a folder. Only real folders

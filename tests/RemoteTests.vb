@@ -167,6 +167,28 @@ Public Class RemoteTests
     End Function
 
     <Fact>
+    Public Async Function AbgebrochenerSftpDownloadEndetBaldOhneLokaleDatei() As Task
+        Dim ziel = Gemeinsam.Ziel(Protokoll.SFTP), lokal = LokalerOrdner()
+        Using c = RemoteClient.Erzeugen(ziel)
+            Dim ordner = Await Testordner(c)
+            Using s = File.Create(Hilfe.RJoin(ordner, "gross.bin"))
+                s.SetLength(1L << 30)
+            End Using
+            Dim q As New TransferQueue(ziel, Nothing)
+            q.Hinzufuegen(TransferJob.Runter(Await Eintrag(c, ordner, "gross.bin"), lokal))
+            Do While q.Erledigt() = 0
+                Await Task.Delay(50)
+            Loop
+            q.Abbrechen()
+            Dim uhr = Stopwatch.StartNew()
+            Await Abarbeiten(q)
+            Assert.InRange(uhr.Elapsed.TotalSeconds, 0, 5)
+            Assert.Empty(q.Fehler)
+            Assert.False(File.Exists(Path.Combine(lokal, "gross.bin")))
+        End Using
+    End Function
+
+    <Fact>
     Public Async Function UeberschreibtOhneFrageWennAbgeschaltet() As Task
         AppSettings.Current.UeberschreibenFragen = False
         Dim ziel = Gemeinsam.Ziel(Protokoll.SFTP), lokal = LokalerOrdner()
