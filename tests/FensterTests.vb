@@ -104,8 +104,7 @@ Public Class FensterTests
     <Fact>
     Public Sub DesktopVerknuepfungOeffnetDieGewaehltenZiele()
         ZieleSetzen(New Target With {.Name = "A"}, New Target With {.Name = "B"})
-        Dim desktop = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
-        Directory.CreateDirectory(desktop)
+        Dim desktop = System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory)
         Gui(Sub()
                 Using f As New ZieleForm
                     f.Show()
@@ -118,6 +117,21 @@ Public Class FensterTests
         Dim verknuepfung = File.ReadAllText(Path.Combine(desktop, "AlviTra - A + B.lnk"))
         Assert.Contains("Arguments=/open ""A"" /open ""B""", verknuepfung)
         Assert.Contains("Description=AlviTra: A + B", verknuepfung)
+    End Sub
+
+    <Fact>
+    Public Sub SendenAnVerknuepfungenFolgenDenZielen()
+        Dim a As New Target With {.Name = "A"}, b As New Target With {.Name = "B"}
+        ZieleSetzen(a, b, New Target With {.Name = "C", .SendenAn = False})
+        AppSettings.Current.Speichern()
+        Dim ordner = Environment.GetFolderPath(Environment.SpecialFolder.SendTo)
+        Dim namen = Function() Directory.GetFiles(ordner).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray()
+        Assert.Equal({"AlviTra - A.lnk", "AlviTra - B.lnk"}, namen())
+        Assert.Contains("Arguments=/send ""A""", File.ReadAllText(Path.Combine(ordner, "AlviTra - A.lnk")))
+        a.Name = "D"
+        b.SendenAn = False
+        AppSettings.Current.Speichern()
+        Assert.Equal({"AlviTra - D.lnk"}, namen())
     End Sub
 
     <Fact>
