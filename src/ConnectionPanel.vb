@@ -244,9 +244,9 @@ Partial Public Class ConnectionPanel
 
     Private Sub ZiehenPruefen(sender As Object, e As DragEventArgs) Handles Baum.DragEnter, Baum.DragOver, Liste.DragEnter, Liste.DragOver
         If _gezogen IsNot Nothing Then
-            ' Bit 8 of KeyState is the Ctrl key. Ctrl copies on the server, and a plain drag
-            ' moves.
-            e.Effect = If((e.KeyState And 8) <> 0, DragDropEffects.Copy, DragDropEffects.Move)
+            ' Bit 8 of KeyState is the Ctrl key; Mono leaves KeyState 0, so ModifierKeys is asked
+            ' too. Ctrl copies on the server, and a plain drag moves.
+            e.Effect = If((e.KeyState And 8) <> 0 OrElse (ModifierKeys And Keys.Control) <> 0, DragDropEffects.Copy, DragDropEffects.Move)
         ElseIf e.Data.GetDataPresent(DataFormats.FileDrop) AndAlso Not e.Data.GetDataPresent(EigenesFormat) Then
             e.Effect = DragDropEffects.Copy
         Else
