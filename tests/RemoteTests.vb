@@ -176,7 +176,7 @@ Public Class RemoteTests
             End Using
             Dim q As New TransferQueue(ziel, Nothing)
             q.Hinzufuegen(TransferJob.Runter(Await Eintrag(c, ordner, "gross.bin"), lokal))
-            Do While q.Erledigt() = 0
+            Do While q.Erledigt() = 0 AndAlso q.Beschaeftigt
                 Await Task.Delay(50)
             Loop
             q.Abbrechen()
