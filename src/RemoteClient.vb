@@ -127,6 +127,9 @@ Public MustInherit Class RemoteClient
 
     Public Async Function KopierenAsync(item As RemoteItem, zielOrdner As String) As Task
         Dim ziel = Hilfe.RJoin(zielOrdner, item.Name)
+        ' A link to a folder is left out and never descended into, as in LoeschenAsync, so a link
+        ' to an ancestor can't copy the folder into itself without end.
+        If item.IsDir AndAlso item.IsLink Then Return
         If item.IsDir Then
             Await OrdnerAsync(ziel)
             ' Each listing and child copy takes the lock separately, so other operations can

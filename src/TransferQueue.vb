@@ -122,6 +122,9 @@ Public Class TransferQueue
             Else
                 Directory.CreateDirectory(j.Lokal)
                 For Each f In Await c.ListeAsync(j.Remote)
+                    ' Links to folders are not descended into, so one to an ancestor can't
+                    ' download the folder into itself without end.
+                    If f.IsDir AndAlso f.IsLink Then Continue For
                     Hinzufuegen(TransferJob.Runter(f, j.Lokal))
                 Next
             End If

@@ -103,12 +103,16 @@ Public Class RemoteTests
             Assert.Empty(q.Fehler)
             Assert.True(q.HatteUploads)
             Assert.Equal(2, q.FertigDateien)
+            ' SFTP lists a link to a folder as a folder; the download leaves it out instead of
+            ' following it without end.
+            If p = Protokoll.SFTP Then Process.Start("ln", $"-s .. {ordner}/quelle/hoch").WaitForExit()
 
             q.Hinzufuegen(TransferJob.Runter(Await Eintrag(c, ordner, "quelle"), Path.Combine(lokal, "zurueck")))
             Await Abarbeiten(q)
             Assert.Empty(q.Fehler)
             Assert.Equal("Inhalt A", File.ReadAllText(Path.Combine(lokal, "zurueck", "quelle", "a.txt")))
             Assert.Equal(gross, File.ReadAllBytes(Path.Combine(lokal, "zurueck", "quelle", "sub", "b.bin")))
+            Assert.False(Directory.Exists(Path.Combine(lokal, "zurueck", "quelle", "hoch")))
             Dim b = Await Eintrag(c, Hilfe.RJoin(ordner, "quelle/sub"), "b.bin")
             Assert.Equal(b.Modified, File.GetLastWriteTime(Path.Combine(lokal, "zurueck", "quelle", "sub", "b.bin")))
         End Using
@@ -147,8 +151,13 @@ Public Class RemoteTests
             Await c.OrdnerAsync(Hilfe.RJoin(ordner, "q"))
             Await c.OrdnerAsync(Hilfe.RJoin(ordner, "z"))
             Await Hochladen(c, Hilfe.RJoin(ordner, "q/f.txt"), "kopiert")
-            Await c.KopierenAsync(Await Eintrag(c, ordner, "q"), Hilfe.RJoin(ordner, "z"))
+            ' A link to the parent folder is left out of the copy instead of being followed without end.
+            If p = Protokoll.SFTP Then Process.Start("ln", $"-s .. {ordner}/q/hoch").WaitForExit()
+            Dim kopie = c.KopierenAsync(Await Eintrag(c, ordner, "q"), Hilfe.RJoin(ordner, "z"))
+            Assert.Same(kopie, Await Task.WhenAny(kopie, Task.Delay(30000)))
+            Await kopie
             Assert.Equal("kopiert", Await Inhalt(c, Hilfe.RJoin(ordner, "z/q/f.txt")))
+            Assert.Null(Await Eintrag(c, Hilfe.RJoin(ordner, "z/q"), "hoch"))
             Assert.Equal("kopiert", Await Inhalt(c, Hilfe.RJoin(ordner, "q/f.txt")))
         End Using
     End Function
