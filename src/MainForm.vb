@@ -314,9 +314,16 @@ Public Class MainForm
                         Dim args = (Await leser.ReadToEndAsync()).Split(vbNullChar).Where(Function(a) a <> "").ToArray()
                         If WindowState = FormWindowState.Minimized Then WindowState = FormWindowState.Normal
                         Activate()
-                        Befehle(args)
+                        ' A failing command is shown and does not count as a pipe error.
+                        Try
+                            Befehle(args)
+                        Catch ex As Exception
+                            MessageBox.Show(Me, ex.Message, "AlviTra", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        End Try
                     End Using
                 End Using
+                ' Only ten pipe errors in a row end the server.
+                fehler = 0
             Catch
                 fehler += 1
             End Try
