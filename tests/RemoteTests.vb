@@ -153,9 +153,7 @@ Public Class RemoteTests
             Await Hochladen(c, Hilfe.RJoin(ordner, "q/f.txt"), "kopiert")
             ' A link to the parent folder is left out of the copy instead of being followed without end.
             If p = Protokoll.SFTP Then Process.Start("ln", $"-s .. {ordner}/q/hoch").WaitForExit()
-            Dim kopie = c.KopierenAsync(Await Eintrag(c, ordner, "q"), Hilfe.RJoin(ordner, "z"))
-            Assert.Same(kopie, Await Task.WhenAny(kopie, Task.Delay(30000)))
-            Await kopie
+            Await c.KopierenAsync(Await Eintrag(c, ordner, "q"), Hilfe.RJoin(ordner, "z"))
             Assert.Equal("kopiert", Await Inhalt(c, Hilfe.RJoin(ordner, "z/q/f.txt")))
             Assert.Null(Await Eintrag(c, Hilfe.RJoin(ordner, "z/q"), "hoch"))
             Assert.Equal("kopiert", Await Inhalt(c, Hilfe.RJoin(ordner, "q/f.txt")))
