@@ -36,7 +36,7 @@ Partial Public Class ConnectionPanel
         TitelLabel.Text = t.Name
 
         AktualisierenKnopf.Font = New Font(Native.SymbolSchrift, 9)
-        AktualisierenKnopf.Text = ChrW(&HE72C)
+        AktualisierenKnopf.Text = ChrW(Native.SymbolAktualisieren)
         ' Underscores in the protocol name are shown as spaces.
         ProtokollText.Text = t.Protokoll.ToString().Replace("_", " ")
 

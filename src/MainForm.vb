@@ -18,9 +18,9 @@ Public Class MainForm
         _startArgumente = args
 
         Dim farbe = SystemColors.ControlText
-        VerbindenMenue.Image = Native.Symbol(59139, Leiste.ImageScalingSize, farbe)
-        ZieleKnopf.Image = Native.Symbol(59645, Leiste.ImageScalingSize, farbe)
-        EinstellungenKnopf.Image = Native.Symbol(59155, Leiste.ImageScalingSize, farbe)
+        VerbindenMenue.Image = Native.Symbol(Native.SymbolVerbinden, Leiste.ImageScalingSize, farbe)
+        ZieleKnopf.Image = Native.Symbol(Native.SymbolListe, Leiste.ImageScalingSize, farbe)
+        EinstellungenKnopf.Image = Native.Symbol(Native.SymbolEinstellungen, Leiste.ImageScalingSize, farbe)
 
         Schnell.ImageScalingSize = LogicalToDeviceUnits(New Size(20, 20))
 
@@ -78,7 +78,7 @@ Public Class MainForm
         Next
 
         Schnell.Items.Clear()
-        Dim zeigenBild = Native.Symbol(59252, Schnell.ImageScalingSize, Color.FromArgb(0, 103, 192))
+        Dim zeigenBild = Native.Symbol(Native.SymbolGlobus, Schnell.ImageScalingSize, Color.FromArgb(0, 103, 192))
         For Each z In Favoriten()
             Schnell.Items.Add(New ToolStripButton(z.Name, zeigenBild, Sub() Zeigen(z)) With {.Padding = New Padding(8, 4, 8, 4), .Margin = New Padding(0, 2, 6, 2), .BackColor = Color.FromArgb(155, 180, 210)})
         Next
