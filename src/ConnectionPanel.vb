@@ -452,7 +452,7 @@ Partial Public Class ConnectionPanel
         ' Only a created file whose path differs from the placeholder counts, so the temp original
         ' itself is ignored.
         Dim erstellt As IO.FileSystemEventHandler = Sub(s, ev) If Not ev.FullPath.Equals(datei, StringComparison.OrdinalIgnoreCase) Then heruntergezogen = ev.FullPath
-        Dim eigeneHandler As New List(Of IO.FileSystemWatcher)
+        Dim waechter As New List(Of IO.FileSystemWatcher)
         For Each lw In IO.DriveInfo.GetDrives().Where(Function(d) d.IsReady AndAlso (d.DriveType = IO.DriveType.Fixed OrElse d.DriveType = IO.DriveType.Removable))
             Try
                 ' There is one watcher per ready fixed or removable drive, filtered on the unique
@@ -464,7 +464,7 @@ Partial Public Class ConnectionPanel
                 ' file is also caught.
                 AddHandler h.Renamed, Sub(s, ev) erstellt.Invoke(s, ev)
                 h.EnableRaisingEvents = True
-                eigeneHandler.Add(h)
+                waechter.Add(h)
             Catch
             End Try
         Next
@@ -478,16 +478,16 @@ Partial Public Class ConnectionPanel
         Dim drop = Liste.DoDragDrop(di, DragDropEffects.Move Or DragDropEffects.Copy)
         ' Ablegen clears _gezogen when the drop lands on this panel's tree or list. A Nothing here
         ' therefore means the drop was internal, and there is no need to wait for a watcher.
-        Dim brieflos = _gezogen Is Nothing
+        Dim internAbgelegt = _gezogen Is Nothing
         _gezogen = Nothing
 
         ' This waits at most 50 × 100 ms = 5 s for Explorer to create the copy. It stops early on
         ' an internal drop or a cancelled drag.
-        For abbruch = 1 To 50
-            If heruntergezogen IsNot Nothing OrElse brieflos OrElse drop = DragDropEffects.None Then Exit For
+        For versuch = 1 To 50
+            If heruntergezogen IsNot Nothing OrElse internAbgelegt OrElse drop = DragDropEffects.None Then Exit For
             Await Task.Delay(100)
         Next
-        eigeneHandler.ForEach(Sub(w) w.Dispose())
+        waechter.ForEach(Sub(w) w.Dispose())
 
         OrdnerLoeschen(IO.Path.GetDirectoryName(datei))
         If heruntergezogen IsNot Nothing Then

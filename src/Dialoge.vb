@@ -32,16 +32,16 @@ Module Dialoge
         If t.HostKey = fingerprint Then Return True
 
         ' True when no key is stored yet; only then is the old key left out of the text.
-        Dim bekannt = String.IsNullOrEmpty(t.HostKey)
+        Dim unbekannt = String.IsNullOrEmpty(t.HostKey)
         ' Kept in a variable so the result can be compared by reference below; anything else means
         ' no connection.
         Dim ja = TaskDialogButton.Yes
         Dim r = TaskDialog.ShowDialog(owner, New TaskDialogPage With {
             .Caption = "AlviTra – " & t.Name,
-            .Icon = If(bekannt, TaskDialogIcon.ShieldBlueBar, TaskDialogIcon.ShieldWarningYellowBar),
-            .Heading = If(bekannt, "Unbekannter Server", "Achtung: Der Server-Schlüssel hat sich geändert!"),
+            .Icon = If(unbekannt, TaskDialogIcon.ShieldBlueBar, TaskDialogIcon.ShieldWarningYellowBar),
+            .Heading = If(unbekannt, "Unbekannter Server", "Achtung: Der Server-Schlüssel hat sich geändert!"),
             .Text = $"{t.Host}:{t.Port}{vbCrLf}{vbCrLf}" &
-                If(bekannt, "", $"Bisher:{vbCrLf}{t.HostKey}{vbCrLf}{vbCrLf}Jetzt:{vbCrLf}") &
+                If(unbekannt, "", $"Bisher:{vbCrLf}{t.HostKey}{vbCrLf}{vbCrLf}Jetzt:{vbCrLf}") &
                 $"{fingerprint}{vbCrLf}{vbCrLf}Diesem Server vertrauen und den Fingerprint speichern?",
             .Buttons = New TaskDialogButtonCollection From {
                 ja,

@@ -15,11 +15,11 @@ Module Program
 
     <STAThread>
     Public Sub Main(args() As String)
-        Dim second As Boolean
+        Dim erster As Boolean
         ' Only the process that creates this session-wide mutex runs the UI. The mutex stays held
         ' until Application.Run returns.
-        Using New Mutex(True, "Local\AlviTra_SingleInstance", second)
-            If Not second Then
+        Using New Mutex(True, "Local\AlviTra_SingleInstance", erster)
+            If Not erster Then
                 ' Startargumente an den schon laufenden Prozess uebergeben
                 Try
                     ' With -1, any process, including the running instance, may bring its window

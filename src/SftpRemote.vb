@@ -94,18 +94,18 @@ Friend Class SftpRemote : Inherits RemoteClient
 
         ' A reconnect drops the previous client first.
         _c?.Dispose()
-        Dim kiRuf = Ziel.Passwort
+        Dim passwort = Ziel.Passwort
         Dim ki As New Renci.SshNet.KeyboardInteractiveAuthenticationMethod(Ziel.Benutzer)
         AddHandler ki.AuthenticationPrompt, Sub(s, e)
                                                 For Each p In e.Prompts
                                                     ' Every interactive prompt gets the same password,
                                                     ' whatever it asks.
-                                                    p.Response = kiRuf
+                                                    p.Response = passwort
                                                 Next
                                             End Sub
 
         Dim methoden As New List(Of Renci.SshNet.AuthenticationMethod) From {
-            New Renci.SshNet.PasswordAuthenticationMethod(Ziel.Benutzer, kiRuf),
+            New Renci.SshNet.PasswordAuthenticationMethod(Ziel.Benutzer, passwort),
             ki
         }
         If Ziel.Schluesseldatei <> "" Then

@@ -81,10 +81,10 @@ Public Class ZieleForm
     End Sub
 
     Private Sub LoeschenKnopf_Click() Handles LoeschenKnopf.Click
-        Dim ld = Auswahl()
-        If ld.Count <> 0 AndAlso
-           MessageBox.Show(Me, $"{ld.Count} Ziel(e) löschen?", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-            ld.ForEach(Sub(t) _ziele.Remove(t))
+        Dim gewaehlt = Auswahl()
+        If gewaehlt.Count <> 0 AndAlso
+           MessageBox.Show(Me, $"{gewaehlt.Count} Ziel(e) löschen?", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+            gewaehlt.ForEach(Sub(t) _ziele.Remove(t))
             NeuLaden({})
         End If
     End Sub
@@ -98,19 +98,19 @@ Public Class ZieleForm
     End Sub
 
     Private Sub VerknuepfungKnopf_Click() Handles VerknuepfungKnopf.Click
-        Dim ld = Auswahl()
-        If ld.Count <> 0 Then
+        Dim gewaehlt = Auswahl()
+        If gewaehlt.Count <> 0 Then
             ' Two targets A and B give "/open "A" /open "B"" and the title "A + B".
-            Dim pa = String.Join(" ", ld.Select(Function(t) $"/open ""{t.Name}"""))
-            Dim ti = String.Join(" + ", ld.Select(Function(t) t.Name))
-            Dim pf = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), $"{Hilfe.Dateiname("AlviTra - " & ti)}.lnk")
+            Dim parameter = String.Join(" ", gewaehlt.Select(Function(t) $"/open ""{t.Name}"""))
+            Dim titel = String.Join(" + ", gewaehlt.Select(Function(t) t.Name))
+            Dim pfad = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), $"{Hilfe.Dateiname("AlviTra - " & titel)}.lnk")
             Try
                 Native.Verknuepfung(
-                    pf,
-                    pa,
-                    "AlviTra: " & ti)
+                    pfad,
+                    parameter,
+                    "AlviTra: " & titel)
 
-                MessageBox.Show(Me, $"Verknüpfung erstellt:{vbCrLf}{pf}{vbCrLf}{vbCrLf}Parameter: {pa}", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show(Me, $"Verknüpfung erstellt:{vbCrLf}{pfad}{vbCrLf}{vbCrLf}Parameter: {parameter}", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
                 MessageBox.Show(Me, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
@@ -118,21 +118,21 @@ Public Class ZieleForm
     End Sub
 
     Private Sub ExportKnopf_Click() Handles ExportKnopf.Click
-        Dim ld = Auswahl()
-        If ld.Count <> 0 Then
+        Dim gewaehlt = Auswahl()
+        If gewaehlt.Count <> 0 Then
             Using dlg As New SaveFileDialog With {
                 .Filter = "AlviTra-Ziele (*.json)|*.json",
-                .FileName = $"{Hilfe.Dateiname(If(ld.Count = 1, ld(0).Name, "Ziele"))}.json"
+                .FileName = $"{Hilfe.Dateiname(If(gewaehlt.Count = 1, gewaehlt(0).Name, "Ziele"))}.json"
                 }
                 If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
                 ' The JSON round trip gives a separate copy, so blanking the passwords below
                 ' leaves the stored targets untouched.
-                Dim ld2 = JsonSerializer.Deserialize(Of List(Of Target))(JsonSerializer.Serialize(ld))
-                For Each t In ld2
+                Dim kopien = JsonSerializer.Deserialize(Of List(Of Target))(JsonSerializer.Serialize(gewaehlt))
+                For Each t In kopien
                     t.PasswortEnc = ""
                     t.SchluesselPasswortEnc = ""
                 Next
-                File.WriteAllText(dlg.FileName, JsonSerializer.Serialize(ld2, New JsonSerializerOptions With {
+                File.WriteAllText(dlg.FileName, JsonSerializer.Serialize(kopien, New JsonSerializerOptions With {
                     .WriteIndented = True
                     }))
             End Using
@@ -145,8 +145,8 @@ Public Class ZieleForm
                 }
             If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
             Try
-                Dim ld = JsonSerializer.Deserialize(Of List(Of Target))(File.ReadAllText(dlg.FileName))
-                For Each t In ld
+                Dim geladen = JsonSerializer.Deserialize(Of List(Of Target))(File.ReadAllText(dlg.FileName))
+                For Each t In geladen
                     ' Names are compared case-insensitively against existing targets only. For
                     ' example, an existing "Server" renames an imported "server" to "server
                     ' (Import)".
@@ -156,8 +156,8 @@ Public Class ZieleForm
                 Next
                 ' Targets are added only after the whole file has parsed, so a bad file leaves the
                 ' list unchanged.
-                _ziele.AddRange(ld)
-                NeuLaden(ld)
+                _ziele.AddRange(geladen)
+                NeuLaden(geladen)
             Catch ex As Exception
                 MessageBox.Show(Me, "Die Datei enthält keine gültigen Ziele." & vbCrLf & ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
