@@ -38,12 +38,7 @@ Public Class AppSettings
     ''' Loaded once on first use. A missing, unreadable or corrupt file gives defaults, which the
     ''' next Speichern writes over.
     ''' </summary>
-    Private Shared _Current As AppSettings = Laden()
-    Public Shared ReadOnly Property Current As AppSettings
-        Get
-            Return _Current
-        End Get
-    End Property
+    Public Shared ReadOnly Property Current As AppSettings = Laden()
 
     Private Shared Function Laden() As AppSettings
         Try

@@ -4,12 +4,7 @@ Imports System.Text.Json
 Public Class ZieleForm
 
     Private ReadOnly _ziele As List(Of Target) = AppSettings.Current.Ziele
-    Private _ZuOeffnen As New List(Of Target)
-    Public ReadOnly Property ZuOeffnen As List(Of Target)
-        Get
-            Return _ZuOeffnen
-        End Get
-    End Property
+    Public ReadOnly Property ZuOeffnen As New List(Of Target)
 
     Private Function Auswahl() As List(Of Target)
         Return Liste.SelectedItems.Cast(Of Target)().ToList()
