@@ -77,7 +77,7 @@ Partial Public Class ConnectionPanel
     Private Sub Liste_ColumnClick(sender As Object, e As ColumnClickEventArgs) Handles Liste.ColumnClick
         ' Clicking the same column toggles the direction, and a new column always starts
         ' ascending. Example: Name, Name, Size gives ascending, descending, ascending.
-        _sortAbsteigend = If(e.Column = _sortSpalte AndAlso Not _sortAbsteigend, True, False)
+        _sortAbsteigend = e.Column = _sortSpalte AndAlso Not _sortAbsteigend
         _sortSpalte = e.Column
 
         ListeFuellen()

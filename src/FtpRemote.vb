@@ -46,11 +46,9 @@ Friend Class FtpRemote : Inherits RemoteClient
 
 
     Protected Overrides Async Function ExistiertCore(pfad As String) As Task(Of Boolean)
-        Dim datei = Await _c.FileExists(pfad)
         ' The folder query only runs when no file exists at the path.
-        If datei Then Return True
-        Dim ordner = Await _c.DirectoryExists(pfad)
-        Return ordner
+        If Await _c.FileExists(pfad) Then Return True
+        Return Await _c.DirectoryExists(pfad)
     End Function
     Protected Overrides Async Function VerbindenCore(ct As Threading.CancellationToken) As Task
         ' A reconnect replaces the old client, so it is disposed first.

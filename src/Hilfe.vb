@@ -20,9 +20,9 @@ Friend Module Hilfe
         Return $"{CInt(Math.Floor(z.TotalHours)):00}:{z.Minutes:00}:{z.Seconds:00}"
     End Function
 
-    Public Function Promille(fertig As Int64, gesamt As Int64) As Integer
+    Public Function Promille(fertig As Long, gesamt As Long) As Integer
         Return If(gesamt > 0,
-            CInt(Math.Clamp(fertig * CType(1000, Int64) \ gesamt, 0L, 1000L)),
+            CInt(Math.Clamp(fertig * 1000L \ gesamt, 0L, 1000L)),
             0)
     End Function
 

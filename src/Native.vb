@@ -81,7 +81,7 @@ Friend Module Native
 
     Private _taskbar As ITaskbarList3
 
-    Public Sub TaskleistenFortschritt(f As Form, fertig As Int64, gesamt As Int64)
+    Public Sub TaskleistenFortschritt(f As Form, fertig As Long, gesamt As Long)
         Try
             ' Created once, lazily. HrInit must run before any other call. All errors are ignored,
             ' so progress is best-effort.

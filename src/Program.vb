@@ -24,7 +24,7 @@ Module Program
                 Try
                     ' With -1, any process, including the running instance, may bring its window
                     ' to the foreground. Without it, Windows can refuse the focus change.
-                    Call AllowSetForegroundWindow(-1)
+                    AllowSetForegroundWindow(-1)
                     Using pipe As New NamedPipeClientStream(".", PipeName, PipeDirection.Out)
                         ' Waits up to 3 s. Any failure is swallowed, and this process exits either
                         ' way.
@@ -39,9 +39,8 @@ Module Program
                 Return
             End If
             Try
-                Dim AltDatei = Application.ExecutablePath & ".alt"
                 ' A missing or locked file is ignored.
-                File.Delete(AltDatei)
+                File.Delete(Application.ExecutablePath & ".alt")
             Catch
             End Try
             Application.EnableVisualStyles()

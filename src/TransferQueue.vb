@@ -161,22 +161,19 @@ Public Class TransferQueue
     End Function
 
     Private Shared Async Function FreierName(c As RemoteClient, j As TransferJob) As Task
-        Dim p As String
-        Dim m As String
-        Dim e As String
-        p = If(j.Upload, j.Remote, j.Lokal)
-        e = Path.GetExtension(p)
-        m = p.Substring(0, p.Length - e.Length)
+        Dim pfad = If(j.Upload, j.Remote, j.Lokal)
+        Dim endung = Path.GetExtension(pfad)
+        Dim stamm = pfad.Substring(0, pfad.Length - endung.Length)
         Dim n = 1
         ' For "a.txt" this tries "a (1).txt", then "a (2).txt", until a name is free; a path
         ' without an extension gets " (n)" at its end.
-        Do While Await Existiert(c, j, $"{m} ({n}){e}")
+        Do While Await Existiert(c, j, $"{stamm} ({n}){endung}")
             n += 1
         Loop
         If j.Upload Then
-            j.Remote = $"{m} ({n}){e}"
+            j.Remote = $"{stamm} ({n}){endung}"
         Else
-            j.Lokal = $"{m} ({n}){e}"
+            j.Lokal = $"{stamm} ({n}){endung}"
         End If
     End Function
 
