@@ -1,6 +1,4 @@
-Imports System.Collections.Concurrent
 Imports System.Threading
-Imports FluentFTP
 
 Partial Public Class ConnectionPanel
     Public Event Schliessen()

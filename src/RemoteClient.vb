@@ -1,6 +1,6 @@
 ''' <summary>
-''' Abstrakte Basis für die Protokoll-Clients (ADR-012). Das
-''' <see cref="BrowserForm"/> arbeitet ausschließlich gegen diese gemeinsame
+''' Abstrakte Basis für die Protokoll-Clients. Das
+''' <see cref="ConnectionPanel"/> arbeitet ausschließlich gegen diese gemeinsame
 ''' Schnittstelle und dispatcht genau ein Mal auf das konkrete Protokoll
 ''' (<see cref="Erzeugen"/>) — SFTP wie FTP/FTPS bleiben damit austauschbar
 ''' und der UI-Code frei von Protokoll-Fallunterscheidungen. Alle
@@ -83,7 +83,7 @@ Public MustInherit Class RemoteClient
     End Function
 
     ''' <summary>Serialisiert eine Operation gegen die protokollgebundene Verbindung
-    ''' (ADR-013) und stellt sicher, dass die Verbindung aufgebaut ist.</summary>
+    ''' und stellt sicher, dass die Verbindung aufgebaut ist.</summary>
     Private Async Function Exklusiv(Of T)(op As Func(Of Task(Of T)), Optional ct As Threading.CancellationToken = Nothing) As Task(Of T)
         ' WaitAsync sits outside the Try, so a cancellation while waiting throws without calling
         ' Release on a slot it never took.
