@@ -50,6 +50,9 @@ Module Program
         ' Starts only after the mutex is released, so the new process becomes the primary
         ' instance.
         If NeuStarten Then Process.Start(Application.ExecutablePath)
+        ' Mono, unlike Windows, waits for every thread once Main returns, also for one left waiting
+        ' on the thread pool (a closed FTP connection), which then runs no more work.
+        System.Environment.Exit(0)
     End Sub
 
 End Module
